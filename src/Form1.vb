@@ -67,8 +67,7 @@ Public Class Form1
             cmbPattern.Items.Clear()   'PatternのComboBoxクリア
             For Each fi As FileInfo In fis
                 fileName = fi.Name   'ファイル名を取得する
-                ' The name is cut at the first dot, so "a.b.xlsx" lists as "a".
-                fileName = fileName.Substring(0, InStr(fileName, ".") - 1)   '拡張子を除外
+                fileName = fileName.Substring(0, InStrRev(fileName, ".") - 1)   '拡張子を除外
                 If InStr(fileName, "$") = 0 Then            ' シート名の一部と飾緒をドロップする
                     cmbPattern.Items.Add(fileName)
                 End If
@@ -671,7 +670,7 @@ Public Class Form1
             Dim Data2Col As Integer = CInt(gdr.Cells(4).Value) - 1  ' 0ベースの列番号(入力２CSV)
             ' Key rows always output the input-1 value, whether matched or not.
             If gdr.Cells(1).Value > "0" Then  ' キーの列
-                If strResult.Length > 0 Then
+                If j > 0 Then
                     strResult = strResult & "," & xlData(Data1Col).ToString
                 Else
                     strResult = xlData(Data1Col).ToString
@@ -681,7 +680,7 @@ Public Class Form1
                 ' are set, then input 2 alone, then input 1 alone, then an empty field.
                 If matchFlg = True Then
                     If gdr.Cells(6).Value <> "" Then  ' 固定値がセットされていたら固定値をセットする
-                        If strResult.Length > 0 Then
+                        If j > 0 Then
                             strResult = strResult & "," & gdr.Cells(6).Value
                         Else
                             strResult = gdr.Cells(6).Value
@@ -692,7 +691,7 @@ Public Class Form1
                         If InStr(gdr.Cells(7).Value, "@") > 0 Then
                             tData = usrFunction(gdr.Cells(7).Value, cData2, Data2Col, i, xlData2)
                         End If
-                        If strResult.Length > 0 Then
+                        If j > 0 Then
                             strResult = strResult & "," & tData
                         Else
                             strResult = tData
@@ -708,7 +707,7 @@ Public Class Form1
                                 tData = """" & tData & """"
                             End If
                         End If
-                        If strResult.Length > 0 Then
+                        If j > 0 Then
                             strResult = strResult & "," & tData
                         Else
                             strResult = tData
@@ -722,7 +721,7 @@ Public Class Form1
                                 tData = """" & tData & """"
                             End If
                         End If
-                        If strResult.Length > 0 Then
+                        If j > 0 Then
                             strResult = strResult & "," & tData
                         Else
                             strResult = tData
@@ -730,26 +729,26 @@ Public Class Form1
                     Else
                         ' An unset column still emits a separator so later fields keep their
                         ' positions.
-                        If strResult.Length > 0 Then
+                        If j > 0 Then
                             strResult = strResult & ","
                         Else
-                            strResult = ","
+                            strResult = ""
                         End If
                     End If
                 Else
                     ' An unmatched row fills only input-1 columns. Fixed values and formulas are
                     ' not applied to it.
                     If gdr.Cells(2).Value > 0 Then
-                        If strResult.Length > 0 Then
+                        If j > 0 Then
                             strResult = strResult & "," & xlData(Data1Col).ToString
                         Else
                             strResult = xlData(Data1Col).ToString
                         End If
                     Else
-                        If strResult.Length > 0 Then
+                        If j > 0 Then
                             strResult = strResult & ","
                         Else
-                            strResult = ","
+                            strResult = ""
                         End If
                     End If
                 End If
@@ -1006,6 +1005,7 @@ Public Class Form1
     '===========================================================
     Private Function usrFunction(ByVal strFunc As String, ByVal chkText As String, ByVal strCol As String, ByVal i As Integer, ByRef xlData As DataRow) As String
         Dim strUsrFunc As String
+        Dim strArgs As String = strFunc   ' 引数は入力のまま使う
         strFunc = strFunc.ToUpper      ' 比較用関数名を大文字に変更
         Dim strTemp As String = ""
         Dim dataDate As DateTime = Nothing
@@ -1017,7 +1017,7 @@ Public Class Form1
         ' date. Unparseable data falls through and ends as an empty field.
         If DateTime.TryParse(chkText, dataDate) And InStr(strFunc, "@DATE") > 0 Then
             ' The text after the first five characters, minus parentheses, is the format.
-            Dim strform As String = strFunc.Substring(5)  ' フォーマット文字列を取得
+            Dim strform As String = strArgs.Substring(5)  ' フォーマット文字列を取得
             strform = strform.Replace("(", "")            ' フォーマット文字列の括弧を取り除く
             strform = strform.Replace(")", "")
             strTemp = Format(dataDate, strform)
@@ -1060,8 +1060,6 @@ Public Class Form1
             strUsrFunc = strTemp
         ElseIf InStr(strFunc, "@LEFT") = 1 Then
             Dim sLen As String  ' ,区切りなしの長さデータ
-            ' LEFT and RIGHT cut only when the 0-based source index is above 0. Source column 1
-            ' passes through unchanged.
             Dim data2Col As Integer = strCol
 
             sLen = strFunc.Substring(5)
@@ -1074,7 +1072,7 @@ Public Class Form1
             End If
 
             Dim [cstr] As String = chkText
-            If data2Col > 0 Then  ' 入力２のCSV列が設定されていた場合
+            If data2Col >= 0 Then  ' 入力２のCSV列が設定されていた場合
                 If IsNumeric(sLen) Then
                     If [cstr].Length >= CInt(sLen) Then
                         strTemp = [cstr].Substring(0, sLen)
@@ -1097,7 +1095,7 @@ Public Class Form1
             sLen = sLen.Replace(")", "")
 
             Dim [cstr] As String = chkText
-            If data2Col > 0 Then  ' 入力２のCSV列が設定されていた場合
+            If data2Col >= 0 Then  ' 入力２のCSV列が設定されていた場合
                 If IsNumeric(sLen) Then
                     Dim intLen As Integer = sLen
                     If [cstr].Length >= intLen Then
@@ -1117,16 +1115,14 @@ Public Class Form1
         ElseIf InStr(strFunc, "@SPLIT") = 1 Then
             ' The arguments are a delimiter and a 1-based part number. The double quotes and
             ' parentheses are removed first. For example, @SPLIT("-",2) on "A-B-C" gives "B".
-            Dim ary As String() = strFunc.Substring(6).Replace("(", "").Replace(")", "").Replace("""", "").Split(",")
+            Dim ary As String() = strArgs.Substring(6).Replace("(", "").Replace(")", "").Replace("""", "").Split(",")
             Dim data2Col As Integer = strCol
             Dim [cstr] As String = chkText
             If InStr([cstr], ary(0)) > 0 Then  ' 区切り文字が存在する場合
                 If ary.Count > 1 Then   ' 配列２つ以上の場合
                     ' A part number that is not an integer throws here.
                     Dim index As Integer = CType(ary(1), Integer) - 1
-                    ' This passes a String where String.Split takes Char, so only the first
-                    ' character of the delimiter does the splitting.
-                    Dim aryData As String() = [cstr].Split(ary(0))
+                    Dim aryData As String() = [cstr].Split(New String() {ary(0)}, StringSplitOptions.None)
                     ' A part number beyond the number of pieces yields an empty field.
                     If aryData.Count > index Then
                         strTemp = aryData(index)
@@ -1134,7 +1130,7 @@ Public Class Form1
                         strTemp = ""
                     End If
                 ElseIf ary.Count = 1 Then
-                    Dim aryData As String() = [cstr].Split(ary(0))
+                    Dim aryData As String() = [cstr].Split(New String() {ary(0)}, StringSplitOptions.None)
                     strTemp = aryData(0)
                 Else
                     strTemp = [cstr]

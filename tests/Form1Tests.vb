@@ -201,4 +201,27 @@ Public Class Form1Tests
         End Try
     End Sub
 
+    <Test>
+    Public Sub FormulasCutAndFormatAsTyped()
+        Dim formula = Function(text As String, data As String) Run("usrFunction", text, data, "0", 0, Nothing)
+        Assert.AreEqual("2026/12/05", formula("@DATE(yyyy/MM/dd)", "2026/12/05"))
+        Assert.AreEqual("b", formula("@SPLIT(""x"",2)", "axb"))
+        Assert.AreEqual("c", formula("@SPLIT(""--"",2)", "a-b--c"))
+        Assert.AreEqual("AB", formula("@LEFT(2)", "ABCDE"))
+        Assert.AreEqual("DE", formula("@RIGHT(2)", "ABCDE"))
+    End Sub
+
+    <Test>
+    Public Sub AnEmptyFirstFieldKeepsTheLineInPlace()
+        Browse(1, WriteCsv("in3.csv", "ID,名前" & vbCrLf & ",伊藤" & vbCrLf))
+        Browse(2, csv2)
+        Assert.AreEqual({",伊藤,,"}, Output(0))
+    End Sub
+
+    <Test>
+    Public Sub APatternNameKeepsItsDots()
+        IO.File.WriteAllText(Path.Combine(folder.FullName, "v1.2.xlsx"), "")
+        Assert.AreEqual("v1.2", Run("PCmbSet", folder))
+    End Sub
+
 End Class
