@@ -836,6 +836,7 @@ Public Class Form1
                 End If
             Next
             patternAdd(patternName)   ' パターンファイルの作成
+            If saveflg = False Then Exit Sub   ' 保存できなかったパターンは登録しない
             cmbPattern.Items.Add(patternName)   'パターン名の追加
             cmbPattern.Text = patternName      ' コンボボックスにパターン名表示
             MessageBox.Show("パターンが「" & patternName & "」という名前で保存されました")
@@ -852,8 +853,9 @@ Public Class Form1
                                               MessageBoxButtons.YesNo) Then
             Dim patternName As String
             patternName = cmbPattern.Text  ' コンボボックスからパターン名表示取得
-            patternUpdate(patternName)  ' パターン更新
-            MessageBox.Show("パターンが「" & patternName & "」が更新されました")
+            If patternUpdate(patternName) Then  ' パターン更新
+                MessageBox.Show("パターンが「" & patternName & "」が更新されました")
+            End If
 
         End If
 
@@ -919,19 +921,20 @@ Public Class Form1
         Finally
             '使った変数を解放
             xlBook.Close()
+            xlApp.Quit()
             xlBook = Nothing
             xlSheet = Nothing
         End Try
-        ' This is reached only when SaveAs succeeded. The caller then sets cmbPattern.Text, and
-        ' the SelectedIndexChanged it raises is skipped, so the grid is not reloaded from the file
-        ' just written.
+        ' This is reached only when SaveAs succeeded, and the caller adds the pattern only then. It
+        ' then sets cmbPattern.Text, and the SelectedIndexChanged it raises is skipped, so the grid
+        ' is not reloaded from the file just written.
         saveflg = True
     End Sub
 
     '===========================================================
     '   パターン更新
     '===========================================================
-    Private Sub patternUpdate(ByVal patternName As String)
+    Private Function patternUpdate(ByVal patternName As String) As Boolean
         Dim strLayout As String
         Dim dirPath As DirectoryInfo
 
@@ -939,6 +942,7 @@ Public Class Form1
         strLayout = System.IO.Path.GetDirectoryName(strLayout)     ' パスを取得
         dirPath = New DirectoryInfo(strLayout & "\layout\")     ' layoutフォルダのパス＋ファイル名を設定
 
+        Dim xlApp As New Excel.Application()
         Dim xlBook As Excel.Workbook = Nothing  'Nothingで初期化
         Dim xlSheet As Excel.Worksheet
         Dim xlFileName As String = patternName & ".xlsx"
@@ -948,7 +952,7 @@ Public Class Form1
             Dim lastRow As Integer
             Dim lastCol As Integer
 
-            xlBook = New Excel.Application().Workbooks.Open(xlFilePath)
+            xlBook = xlApp.Workbooks.Open(xlFilePath)
             xlSheet = xlBook.Worksheets(1)                  '処理対象のシートを選択する
 
             ' End(xlDown) and End(xlToRight) find the contiguous filled block from A1. That block
@@ -987,17 +991,19 @@ Public Class Form1
             Next
         Catch ex As Exception
             MessageBox.Show(ex.Message)
-            Exit Sub
+            Return False
         Finally
             If xlBook IsNot Nothing Then
                 xlBook.Save()
                 xlBook.Close()
             End If
+            xlApp.Quit()
             xlBook = Nothing
             xlSheet = Nothing
         End Try
+        Return True
 
-    End Sub
+    End Function
 
 
     '===========================================================

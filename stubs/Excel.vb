@@ -11,6 +11,10 @@ Namespace Microsoft.Office.Interop.Excel
 
     Public Class Application
         Public ReadOnly Property Workbooks As New Workbooks()
+
+        ' There is no Excel process here to end: each workbook is closed by its own Close.
+        Public Sub Quit()
+        End Sub
     End Class
 
     Public Class Workbooks

@@ -1,8 +1,8 @@
 Imports CsvMatching
 
 ' Each test starts Form1 as the program does (Show runs its Load, and so InitProc with the trial
-' check), then reaches its handlers and private members through reflection. No test may reach a
-' MessageBox, InputBox or file dialog: they wait for a person.
+' check), then reaches its handlers and private members through reflection. A MessageBox or
+' InputBox is reached only inside Answering; no test may reach a file dialog.
 <TestFixture>
 Public Class Form1Tests
 
@@ -73,6 +73,22 @@ Public Class Form1Tests
         combo.Name = "項目名" & n
         Run("InDataSet" & n)
     End Sub
+
+    ' Runs action, answering each MessageBox or InputBox it opens with its first button, after
+    ' typing answer into an InputBox.
+    Private Function Answering(answer As String, action As Func(Of Object)) As Object
+        Using timer As New Timer With {.Interval = 100}
+            AddHandler timer.Tick,
+                Sub()
+                    For Each dialog In Application.OpenForms.Cast(Of Form).Where(Function(open) open IsNot form).ToArray()
+                        For Each box In dialog.Controls.OfType(Of TextBox)() : box.Text = answer : Next
+                        dialog.Controls.OfType(Of Button)().First().PerformClick()
+                    Next
+                End Sub
+            timer.Start()
+            Return action()
+        End Using
+    End Function
 
     ' editData for each input-1 row, as データ出力 calls it; count is the match count.
     Private Function Output(ByRef count As Integer) As String()
@@ -172,8 +188,13 @@ Public Class Form1Tests
     Public Sub RegisteringWritesAPatternThatReadsBack()
         Grid.Rows(1).Cells(6).Value = "B"
         Dim before = {Column(0), Column(1), Column(2), Column(4), Column(6), Column(7)}
-        Run("patternAdd", "added")
+        Directory.CreateDirectory(LayoutFile("unsaved"))
         Try
+            ' A pattern that could not be saved is not listed, and the grid stays.
+            Answering("unsaved", Function() Run("btnPatternAdd_Click", Nothing, EventArgs.Empty))
+            Assert.AreEqual({"sample"}, CType(Member("cmbPattern"), ComboBox).Items)
+            Assert.AreEqual(before(0), Column(0))
+            Run("patternAdd", "added")
             Using book As New ClosedXML.Excel.XLWorkbook(LayoutFile("added"))
                 Assert.AreEqual("added", book.Worksheet(1).Name)
             End Using
@@ -182,6 +203,7 @@ Public Class Form1Tests
             Assert.AreEqual(before, {Column(0), Column(1), Column(2), Column(4), Column(6), Column(7)})
         Finally
             File.Delete(LayoutFile("added"))
+            Directory.Delete(LayoutFile("unsaved"))
         End Try
     End Sub
 
@@ -196,6 +218,8 @@ Public Class Form1Tests
             Run("PatternRead", LayoutFile("updated"), "updated")
             Assert.AreEqual({"ID", "氏名"}, Column(0))
             Assert.AreEqual({"X", ""}, Column(6))
+            ' A pattern whose file is gone is not reported as updated.
+            Assert.AreEqual(False, Answering("", Function() Run("patternUpdate", "missing")))
         Finally
             File.Delete(LayoutFile("updated"))
         End Try
