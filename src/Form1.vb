@@ -565,20 +565,23 @@ Public Class Form1
             Dim OutCount As Integer = 0
             ' Each input-1 row yields at most one output line, and HitCount counts the input-1
             ' rows that found a match.
-            For i = 0 To InDataTable1.Rows.Count - 1
-                strOutData = editData(i, HitCount)
-                ' Results of zero or one character are not written. OutCount counts only the lines
-                ' written.
-                If strOutData.Length > 1 Then
-                    sw.WriteLine(strOutData)
-                    OutCount = OutCount + 1
-                    ' The writer is flushed every 5 written lines.
-                    If (OutCount Mod 5 = 0) Then
-                        sw.Flush()
+            Try
+                For i = 0 To InDataTable1.Rows.Count - 1
+                    strOutData = editData(i, HitCount)
+                    ' Results of zero or one character are not written. OutCount counts only the lines
+                    ' written.
+                    If strOutData.Length > 1 Then
+                        sw.WriteLine(strOutData)
+                        OutCount = OutCount + 1
+                        ' The writer is flushed every 5 written lines.
+                        If (OutCount Mod 5 = 0) Then
+                            sw.Flush()
+                        End If
                     End If
-                End If
-            Next
-            sw.Close()
+                Next
+            Finally
+                sw.Close()
+            End Try
             sw = Nothing
             ' This stays disabled until an input file is browsed again.
             btnSubmit.Enabled = False
@@ -620,11 +623,11 @@ Public Class Form1
         For j As Integer = 0 To dgv.Rows.Count - 1
             Dim gdr As DataGridViewRow = dgv.Rows(j)
 
-            If IsNumeric(gdr.Cells(1).Value) Then ' キーが設定されている
+            ' A key row counts only when both of its columns are set. Stored numbers are 1-based,
+            ' with 0 meaning unset.
+            If IsNumeric(gdr.Cells(1).Value) And gdr.Cells(2).Value > 0 And gdr.Cells(4).Value > 0 Then ' キーが設定されている
                 ReDim Preserve colNo1(intKeyCount)
                 ReDim Preserve colNo2(intKeyCount)
-                ' Stored numbers are 1-based, with 0 meaning unset, so an unset column becomes -1
-                ' here.
                 colNo1(intKeyCount) = CInt(gdr.Cells(2).Value) - 1  ' 0ベースの列番号(入力1CSV)
                 colNo2(intKeyCount) = CInt(gdr.Cells(4).Value) - 1  ' 0ベースの列番号(入力２CSV)
 
@@ -668,12 +671,12 @@ Public Class Form1
             Dim gdr As DataGridViewRow = dgv.Rows(j)
             Dim Data1Col As Integer = CInt(gdr.Cells(2).Value) - 1  ' 0ベースの列番号(入力1CSV)
             Dim Data2Col As Integer = CInt(gdr.Cells(4).Value) - 1  ' 0ベースの列番号(入力２CSV)
-            ' Key rows always output the input-1 value, whether matched or not.
-            If gdr.Cells(1).Value > "0" Then  ' キーの列
+            ' Key rows with an input-1 column always output its value, whether matched or not.
+            If gdr.Cells(1).Value > "0" And Data1Col >= 0 Then  ' キーの列
                 If j > 0 Then
-                    strResult = strResult & "," & xlData(Data1Col).ToString
+                    strResult = strResult & "," & CsvField(xlData(Data1Col).ToString)
                 Else
-                    strResult = xlData(Data1Col).ToString
+                    strResult = CsvField(xlData(Data1Col).ToString)
                 End If
             Else
                 ' For a matched row the precedence is: fixed value, then input 2 when both columns
@@ -686,10 +689,13 @@ Public Class Form1
                             strResult = gdr.Cells(6).Value
                         End If
                     ElseIf gdr.Cells(2).Value > 0 And gdr.Cells(4).Value > 0 Then  ' 両方のCSV列が設定されていた場合
-                        Dim cData2 As String = xlData2(Data2Col).ToString  ' コンボボックスで選択されていた項目データ
+                        Dim cData2 As String = CsvField(xlData2(Data2Col).ToString)  ' コンボボックスで選択されていた項目データ
                         Dim tData As String = cData2
                         If InStr(gdr.Cells(7).Value, "@") > 0 Then
                             tData = usrFunction(gdr.Cells(7).Value, cData2, Data2Col, i, xlData2)
+                            If InStr(tData, ",") > 0 Then
+                                tData = """" & tData & """"
+                            End If
                         End If
                         If j > 0 Then
                             strResult = strResult & "," & tData
@@ -697,7 +703,7 @@ Public Class Form1
                             strResult = tData
                         End If
                     ElseIf gdr.Cells(4).Value > 0 Then  ' 入力２のCSV列が設定されていた場合
-                        Dim cData2 As String = xlData2(Data2Col).ToString  ' コンボボックスで選択されていた項目データ
+                        Dim cData2 As String = CsvField(xlData2(Data2Col).ToString)  ' コンボボックスで選択されていた項目データ
                         Dim tData As String = cData2
                         If InStr(gdr.Cells(7).Value, "@") > 0 Then
                             tData = usrFunction(gdr.Cells(7).Value, cData2, Data2Col, i, xlData2)
@@ -713,7 +719,7 @@ Public Class Form1
                             strResult = tData
                         End If
                     ElseIf gdr.Cells(2).Value > 0 Then  ' 入力１のCSV列が設定されていた場合
-                        Dim cData1 As String = xlData(Data1Col).ToString  ' コンボボックスで選択されていた項目データ
+                        Dim cData1 As String = CsvField(xlData(Data1Col).ToString)  ' コンボボックスで選択されていた項目データ
                         Dim tData As String = cData1
                         If InStr(gdr.Cells(7).Value, "@") > 0 Then
                             tData = usrFunction(gdr.Cells(7).Value, cData1, Data1Col, i, xlData)
@@ -740,9 +746,9 @@ Public Class Form1
                     ' not applied to it.
                     If gdr.Cells(2).Value > 0 Then
                         If j > 0 Then
-                            strResult = strResult & "," & xlData(Data1Col).ToString
+                            strResult = strResult & "," & CsvField(xlData(Data1Col).ToString)
                         Else
-                            strResult = xlData(Data1Col).ToString
+                            strResult = CsvField(xlData(Data1Col).ToString)
                         End If
                     Else
                         If j > 0 Then
@@ -761,6 +767,16 @@ Public Class Form1
             strResult = ""
         End If
         Return strResult
+    End Function
+
+    '===========================================================
+    ' CSVの項目データ（,"改行を含む場合は""で囲む）
+    '===========================================================
+    Private Function CsvField(ByVal strData As String) As String
+        If strData.IndexOfAny({","c, """"c, ControlChars.Cr, ControlChars.Lf}) >= 0 Then
+            Return """" & strData.Replace("""", """""") & """"
+        End If
+        Return strData
     End Function
 
     '===========================================================
@@ -1032,18 +1048,17 @@ Public Class Form1
             Dim strWork As String
             Dim intWork As Integer
 
-            ' The width is read only on the first input-1 row, e.g. "@SEQ(3)" sets 3. A failed
-            ' parse sets 0.
-            If (i = 0) Then   ' ロジックの2回目以降は実行しない
-                Dim strLen As String = strFunc.Substring(4)  ' 文字列長を取得
-                strLen = strLen.Replace("(", "")            '括弧を取り除く
-                strLen = strLen.Replace(")", "")
+            ' The width is read on every call, e.g. "@SEQ(3)" sets 3. No width or a failed parse
+            ' sets 0.
+            intLen1 = 0
+            Dim strLen As String = strFunc.Substring(4)  ' 文字列長を取得
+            strLen = strLen.Replace("(", "")            '括弧を取り除く
+            strLen = strLen.Replace(")", "")
 
-                If strLen.Length > 0 Then
-                    Integer.TryParse(strLen, intLen1)    ' 長さ文字列を数字に変換
-                End If
-
+            If strLen.Length > 0 Then
+                Integer.TryParse(strLen, intLen1)    ' 長さ文字列を数字に変換
             End If
+
             ' The number comes from the input-1 row index, not the output count. With @SEQ(3), row
             ' i=4 gives "005". Rows dropped by match-only leave gaps, and widths of 0 or above 5
             ' give no padding.

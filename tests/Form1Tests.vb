@@ -172,6 +172,12 @@ Public Class Form1Tests
         Browse(1, csv1)
         Browse(2, csv2)
         Dim count As Integer
+        ' A key row without a column in one of the files is not compared.
+        Grid.Rows(1).Cells(1).Value = "2"
+        Grid.Rows(2).Cells(1).Value = "3"
+        Assert.AreEqual({"1,佐藤,東京,A", "2,鈴木,大阪,A", "3,高橋,,"}, Output(count))
+        Assert.AreEqual(2, count)
+        Grid.Rows(2).Cells(1).Value = ""
         ' Two key rows: ID and the name must both agree, so 2,鈴木 does not match 2,田中.
         Grid.Rows(1).Cells(1).Value = "2"
         Grid.Rows(1).Cells(4).Value = 3
@@ -233,13 +239,15 @@ Public Class Form1Tests
         Assert.AreEqual("c", formula("@SPLIT(""--"",2)", "a-b--c"))
         Assert.AreEqual("AB", formula("@LEFT(2)", "ABCDE"))
         Assert.AreEqual("DE", formula("@RIGHT(2)", "ABCDE"))
+        ' The width holds for every row, also when the first row did not match.
+        Assert.AreEqual("005", Run("usrFunction", "@SEQ(3)", "x", "0", 4, Nothing))
     End Sub
 
     <Test>
-    Public Sub AnEmptyFirstFieldKeepsTheLineInPlace()
-        Browse(1, WriteCsv("in3.csv", "ID,名前" & vbCrLf & ",伊藤" & vbCrLf))
+    Public Sub EachFieldKeepsItsPlace()
+        Browse(1, WriteCsv("in3.csv", "ID,名前" & vbCrLf & ",伊藤" & vbCrLf & "1,""佐,""""藤""""""" & vbCrLf))
         Browse(2, csv2)
-        Assert.AreEqual({",伊藤,,"}, Output(0))
+        Assert.AreEqual({",伊藤,,", "1,""佐,""""藤"""""",東京,A"}, Output(0))
     End Sub
 
     <Test>
