@@ -7,7 +7,7 @@ Public Class Form1
     Dim InDataTable2 As DataTable = New DataTable
     Dim cmbColumn1 As New DataGridViewComboBoxColumn
     Dim cmbColumn2 As New DataGridViewComboBoxColumn
-    Dim intLen1 As Integer = 0
+    Dim intSeqLen As Integer = 0
     Dim dataGridViewComboBox1 As DataGridViewComboBoxEditingControl = Nothing
     Dim dataGridViewComboBox2 As DataGridViewComboBoxEditingControl = Nothing
     Dim saveflg As Boolean = False
@@ -147,9 +147,9 @@ Public Class Form1
         ' InStrRev returns the 1-based position of the last dot. Used as a 0-based Substring
         ' start, it skips the dot itself. For "p.xls", the position is 2 and Substring(2) is
         ' "xls".
-        Dim extName As Integer = InStrRev(xlFileName, ".")
+        Dim extPos As Integer = InStrRev(xlFileName, ".")
 
-        If xlFileName.Substring(extName) = "xls" Then
+        If xlFileName.Substring(extPos) = "xls" Then
             ' Only ".xls" uses Jet with Excel 8.0, and every other extension uses ACE. With
             ' HDR=YES the first sheet row becomes column names, so layout data starts at row 2.
             cnString = "Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" + xlFileName +
@@ -195,9 +195,9 @@ Public Class Form1
     '=============================================================================
     Private Function GetSheetName(ByVal xlFileName As String) As String
         Dim cn As New OleDb.OleDbConnection()
-        Dim extName As Integer = InStrRev(xlFileName, ".")
+        Dim extPos As Integer = InStrRev(xlFileName, ".")
 
-        If xlFileName.Substring(extName) = "xls" Then
+        If xlFileName.Substring(extPos) = "xls" Then
             cn = New OleDb.OleDbConnection("Provider = Microsoft.Jet.OLEDB.4.0; Data Source=" &
                  xlFileName & ";Extended Properties=""Excel 8.0;HDR=YES;""")
         Else
@@ -444,16 +444,16 @@ Public Class Form1
     '   DataGridViewのセル入力の終了
     '===========================================================
     Private Sub dgv_CellEnter(sender As Object, e As DataGridViewCellEventArgs) Handles dgv.CellEnter
-        Dim combobox As DataGridView = CType(sender, DataGridView)
+        Dim dGrid As DataGridView = CType(sender, DataGridView)
 
-        If combobox.Columns(e.ColumnIndex).Name = "項目名1" Then
-            If TypeOf combobox.Columns(e.ColumnIndex) Is DataGridViewComboBoxColumn Then
+        If dGrid.Columns(e.ColumnIndex).Name = "項目名1" Then
+            If TypeOf dGrid.Columns(e.ColumnIndex) Is DataGridViewComboBoxColumn Then
                 ' F4 opens the drop-down as soon as a combo cell is entered.
                 SendKeys.Send("{F4}")
             End If
         End If
-        If combobox.Columns(e.ColumnIndex).Name = "項目名2" Then
-            If TypeOf combobox.Columns(e.ColumnIndex) Is DataGridViewComboBoxColumn Then
+        If dGrid.Columns(e.ColumnIndex).Name = "項目名2" Then
+            If TypeOf dGrid.Columns(e.ColumnIndex) Is DataGridViewComboBoxColumn Then
                 SendKeys.Send("{F4}")
             End If
         End If
@@ -481,13 +481,13 @@ Public Class Form1
     '===========================================================
     Private Sub dgv_EditingControlShowing(sender As Object, e As DataGridViewEditingControlShowingEventArgs) Handles dgv.EditingControlShowing
         If TypeOf e.Control Is DataGridViewComboBoxEditingControl Then
-            Dim combobox As DataGridView = CType(sender, DataGridView)
+            Dim dGrid As DataGridView = CType(sender, DataGridView)
 
-            If combobox.CurrentCell.OwningColumn.Name = "項目名1" Then
+            If dGrid.CurrentCell.OwningColumn.Name = "項目名1" Then
                 dataGridViewComboBox1 = CType(e.Control, DataGridViewComboBoxEditingControl)
                 AddHandler dataGridViewComboBox1.SelectedIndexChanged, New EventHandler(AddressOf dataGridViewComboBox1_SelectedIndexChanged)
             End If
-            If combobox.CurrentCell.OwningColumn.Name = "項目名2" Then
+            If dGrid.CurrentCell.OwningColumn.Name = "項目名2" Then
                 dataGridViewComboBox2 = CType(e.Control, DataGridViewComboBoxEditingControl)
                 AddHandler dataGridViewComboBox2.SelectedIndexChanged, New EventHandler(AddressOf dataGridViewComboBox2_SelectedIndexChanged)
             End If
@@ -614,9 +614,9 @@ Public Class Form1
         Dim colNo2(0) As Integer
         ' After the scan, this holds the matched row. When nothing matched it holds the last
         ' input-2 row, but it is then read only when matchFlg is True.
-        Dim xlData2 As DataRow = Nothing
+        Dim inData2 As DataRow = Nothing
 
-        Dim xlData As DataRow = InDataTable1.Rows(i)
+        Dim inData1 As DataRow = InDataTable1.Rows(i)
 
         Dim intKeyCount As Integer = 0
 
@@ -640,23 +640,23 @@ Public Class Form1
         ' Each input-1 row scans input 2 from the top, and the first match wins. The cost is rows1
         ' × rows2 comparisons.
         For j As Integer = 0 To InDataTable2.Rows.Count - 1
-            xlData2 = InDataTable2.Rows(j)
+            inData2 = InDataTable2.Rows(j)
 
             Select Case UBound(colNo1)
                 Case 0  ' キーが一つ２列のデータ
-                    If xlData(colNo1(0)) = xlData2(colNo2(0)) Then
+                    If inData1(colNo1(0)) = inData2(colNo2(0)) Then
                         matchFlg = True
                         mCount = mCount + 1
                         Exit For  ' Key合致
                     End If
                 Case 1  ' キーが２つ３列のデータ
-                    If xlData(colNo1(0)) = xlData2(colNo2(0)) And xlData(colNo1(1)) = xlData2(colNo2(1)) Then
+                    If inData1(colNo1(0)) = inData2(colNo2(0)) And inData1(colNo1(1)) = inData2(colNo2(1)) Then
                         matchFlg = True
                         mCount = mCount + 1
                         Exit For  ' Key合致
                     End If
                 Case 2
-                    If xlData(colNo1(0)) = xlData2(colNo2(0)) And xlData(colNo1(1)) = xlData2(colNo2(1)) And xlData(colNo1(2)) = xlData2(colNo2(2)) Then
+                    If inData1(colNo1(0)) = inData2(colNo2(0)) And inData1(colNo1(1)) = inData2(colNo2(1)) And inData1(colNo1(2)) = inData2(colNo2(2)) Then
                         matchFlg = True
                         mCount = mCount + 1
                         Exit For  ' Key合致
@@ -674,9 +674,9 @@ Public Class Form1
             ' Key rows with an input-1 column always output its value, whether matched or not.
             If gdr.Cells(1).Value > "0" And Data1Col >= 0 Then  ' キーの列
                 If j > 0 Then
-                    strResult = strResult & "," & CsvField(xlData(Data1Col).ToString)
+                    strResult = strResult & "," & CsvField(inData1(Data1Col).ToString)
                 Else
-                    strResult = CsvField(xlData(Data1Col).ToString)
+                    strResult = CsvField(inData1(Data1Col).ToString)
                 End If
             Else
                 ' For a matched row the precedence is: fixed value, then input 2 when both columns
@@ -689,10 +689,10 @@ Public Class Form1
                             strResult = gdr.Cells(6).Value
                         End If
                     ElseIf gdr.Cells(2).Value > 0 And gdr.Cells(4).Value > 0 Then  ' 両方のCSV列が設定されていた場合
-                        Dim cData2 As String = CsvField(xlData2(Data2Col).ToString)  ' コンボボックスで選択されていた項目データ
+                        Dim cData2 As String = CsvField(inData2(Data2Col).ToString)  ' コンボボックスで選択されていた項目データ
                         Dim tData As String = cData2
                         If InStr(gdr.Cells(7).Value, "@") > 0 Then
-                            tData = usrFunction(gdr.Cells(7).Value, cData2, Data2Col, i, xlData2)
+                            tData = usrFunction(gdr.Cells(7).Value, cData2, Data2Col, i, inData2)
                             If InStr(tData, ",") > 0 Then
                                 tData = """" & tData & """"
                             End If
@@ -703,10 +703,10 @@ Public Class Form1
                             strResult = tData
                         End If
                     ElseIf gdr.Cells(4).Value > 0 Then  ' 入力２のCSV列が設定されていた場合
-                        Dim cData2 As String = CsvField(xlData2(Data2Col).ToString)  ' コンボボックスで選択されていた項目データ
+                        Dim cData2 As String = CsvField(inData2(Data2Col).ToString)  ' コンボボックスで選択されていた項目データ
                         Dim tData As String = cData2
                         If InStr(gdr.Cells(7).Value, "@") > 0 Then
-                            tData = usrFunction(gdr.Cells(7).Value, cData2, Data2Col, i, xlData2)
+                            tData = usrFunction(gdr.Cells(7).Value, cData2, Data2Col, i, inData2)
                             ' A formula result containing a comma is wrapped in double quotes so
                             ' it stays one CSV field.
                             If InStr(tData, ",") > 0 Then
@@ -719,10 +719,10 @@ Public Class Form1
                             strResult = tData
                         End If
                     ElseIf gdr.Cells(2).Value > 0 Then  ' 入力１のCSV列が設定されていた場合
-                        Dim cData1 As String = CsvField(xlData(Data1Col).ToString)  ' コンボボックスで選択されていた項目データ
+                        Dim cData1 As String = CsvField(inData1(Data1Col).ToString)  ' コンボボックスで選択されていた項目データ
                         Dim tData As String = cData1
                         If InStr(gdr.Cells(7).Value, "@") > 0 Then
-                            tData = usrFunction(gdr.Cells(7).Value, cData1, Data1Col, i, xlData)
+                            tData = usrFunction(gdr.Cells(7).Value, cData1, Data1Col, i, inData1)
                             If InStr(tData, ",") > 0 Then
                                 tData = """" & tData & """"
                             End If
@@ -746,9 +746,9 @@ Public Class Form1
                     ' not applied to it.
                     If gdr.Cells(2).Value > 0 Then
                         If j > 0 Then
-                            strResult = strResult & "," & CsvField(xlData(Data1Col).ToString)
+                            strResult = strResult & "," & CsvField(inData1(Data1Col).ToString)
                         Else
-                            strResult = CsvField(xlData(Data1Col).ToString)
+                            strResult = CsvField(inData1(Data1Col).ToString)
                         End If
                     Else
                         If j > 0 Then
@@ -906,14 +906,14 @@ Public Class Form1
         xlSheet.Cells(rNum, 6) = "数式"
         xlSheet.Name = patternName
 
-        Dim elseRow As Integer
+        Dim endRow As Integer
         ' Header row 1 plus one row per grid row. For example, 5 grid rows fill rows 2 to 6.
-        elseRow = dgv.Rows.Count + 1
+        endRow = dgv.Rows.Count + 1
 
         ' Text format keeps names, keys, fixed values and "@" formulas as typed. Columns C and D
         ' stay numeric so they parse back as integers.
-        xlSheet.Range(xlSheet.Cells(2, 1), xlSheet.Cells(elseRow, 2)).NumberFormat = "@"
-        xlSheet.Range(xlSheet.Cells(2, 5), xlSheet.Cells(elseRow, 6)).NumberFormat = "@"
+        xlSheet.Range(xlSheet.Cells(2, 1), xlSheet.Cells(endRow, 2)).NumberFormat = "@"
+        xlSheet.Range(xlSheet.Cells(2, 5), xlSheet.Cells(endRow, 6)).NumberFormat = "@"
 
         For i As Integer = 0 To dgv.Rows.Count - 1
             rNum = rNum + 1
@@ -988,11 +988,11 @@ Public Class Form1
             ' The sheet is renamed to the pattern so XlRead can find "[name$]".
             xlSheet.Name = patternName
 
-            Dim elseRow As Integer
-            elseRow = dgv.Rows.Count + 1
+            Dim endRow As Integer
+            endRow = dgv.Rows.Count + 1
 
-            xlSheet.Range(xlSheet.Cells(2, 1), xlSheet.Cells(elseRow, 2)).NumberFormat = "@"
-            xlSheet.Range(xlSheet.Cells(2, 5), xlSheet.Cells(elseRow, 6)).NumberFormat = "@"
+            xlSheet.Range(xlSheet.Cells(2, 1), xlSheet.Cells(endRow, 2)).NumberFormat = "@"
+            xlSheet.Range(xlSheet.Cells(2, 5), xlSheet.Cells(endRow, 6)).NumberFormat = "@"
 
             For i As Integer = 0 To dgv.Rows.Count - 1
                 rNum = rNum + 1
@@ -1025,7 +1025,7 @@ Public Class Form1
     '===========================================================
     ' DataGridViewの数式セルの処理
     '===========================================================
-    Private Function usrFunction(ByVal strFunc As String, ByVal chkText As String, ByVal strCol As String, ByVal i As Integer, ByRef xlData As DataRow) As String
+    Private Function usrFunction(ByVal strFunc As String, ByVal chkText As String, ByVal strCol As String, ByVal i As Integer, ByRef inData As DataRow) As String
         Dim strUsrFunc As String
         Dim strArgs As String = strFunc   ' 引数は入力のまま使う
         strFunc = strFunc.ToUpper      ' 比較用関数名を大文字に変更
@@ -1050,20 +1050,20 @@ Public Class Form1
 
             ' The width is read on every call, e.g. "@SEQ(3)" sets 3. No width or a failed parse
             ' sets 0.
-            intLen1 = 0
+            intSeqLen = 0
             Dim strLen As String = strFunc.Substring(4)  ' 文字列長を取得
             strLen = strLen.Replace("(", "")            '括弧を取り除く
             strLen = strLen.Replace(")", "")
 
             If strLen.Length > 0 Then
-                Integer.TryParse(strLen, intLen1)    ' 長さ文字列を数字に変換
+                Integer.TryParse(strLen, intSeqLen)    ' 長さ文字列を数字に変換
             End If
 
             ' The number comes from the input-1 row index, not the output count. With @SEQ(3), row
             ' i=4 gives "005". Rows dropped by match-only leave gaps, and widths of 0 or above 5
             ' give no padding.
             intWork = i + 1
-            Select Case intLen1
+            Select Case intSeqLen
                 Case 1
                     strWork = intWork.ToString("0")
                 Case 2
