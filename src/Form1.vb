@@ -1025,8 +1025,7 @@ Public Class Form1
     '===========================================================
     ' DataGridViewの数式セルの処理
     '===========================================================
-    Private Function usrFunction(ByVal strFunc As String, ByVal chkText As String, ByVal strCol As String, ByVal i As Integer, ByRef inData As DataRow) As String
-        Dim strUsrFunc As String
+    Private Function usrFunction(ByVal strFunc As String, ByVal chkText As String, ByVal dataCol As Integer, ByVal i As Integer, ByRef inData As DataRow) As String
         Dim strArgs As String = strFunc   ' 引数は入力のまま使う
         strFunc = strFunc.ToUpper      ' 比較用関数名を大文字に変更
         Dim strTemp As String = ""
@@ -1043,9 +1042,7 @@ Public Class Form1
             strform = strform.Replace("(", "")            ' フォーマット文字列の括弧を取り除く
             strform = strform.Replace(")", "")
             strTemp = Format(dataDate, strform)
-            strUsrFunc = strTemp
         ElseIf InStr(strFunc, "@SEQ") = 1 Then
-            Dim strWork As String
             Dim intWork As Integer
 
             ' The width is read on every call, e.g. "@SEQ(3)" sets 3. No width or a failed parse
@@ -1065,23 +1062,20 @@ Public Class Form1
             intWork = i + 1
             Select Case intSeqLen
                 Case 1
-                    strWork = intWork.ToString("0")
+                    strTemp = intWork.ToString("0")
                 Case 2
-                    strWork = intWork.ToString("00")
+                    strTemp = intWork.ToString("00")
                 Case 3
-                    strWork = intWork.ToString("000")
+                    strTemp = intWork.ToString("000")
                 Case 4
-                    strWork = intWork.ToString("0000")
+                    strTemp = intWork.ToString("0000")
                 Case 5
-                    strWork = intWork.ToString("00000")
+                    strTemp = intWork.ToString("00000")
                 Case Else
-                    strWork = intWork.ToString
+                    strTemp = intWork.ToString
             End Select
-            strTemp = strWork
-            strUsrFunc = strTemp
         ElseIf InStr(strFunc, "@LEFT") = 1 Then
             Dim sLen As String  ' ,区切りなしの長さデータ
-            Dim data2Col As Integer = strCol
 
             sLen = strFunc.Substring(5)
             sLen = sLen.Replace("(", "")
@@ -1092,58 +1086,51 @@ Public Class Form1
                 sLen = sLen.Split(",")(0)  ' 最初のパラメータのみ処理
             End If
 
-            Dim [cstr] As String = chkText
-            If data2Col >= 0 Then  ' 入力２のCSV列が設定されていた場合
+            If dataCol >= 0 Then  ' 入力２のCSV列が設定されていた場合
                 If IsNumeric(sLen) Then
-                    If [cstr].Length >= CInt(sLen) Then
-                        strTemp = [cstr].Substring(0, sLen)
+                    If chkText.Length >= CInt(sLen) Then
+                        strTemp = chkText.Substring(0, sLen)
                     Else
-                        strTemp = [cstr]
+                        strTemp = chkText
                     End If
                 Else
-                    strTemp = [cstr]
+                    strTemp = chkText
                 End If
             Else   ' 入力２のCSV列が設定されていない場合
-                strTemp = [cstr]
+                strTemp = chkText
             End If
-            strUsrFunc = strTemp
         ElseIf InStr(strFunc, "@RIGHT") = 1 Then
             Dim sLen As String  ' ,区切りなしの長さデータ
-            Dim data2Col As Integer = strCol
 
             sLen = strFunc.Substring(6)
             sLen = sLen.Replace("(", "")
             sLen = sLen.Replace(")", "")
 
-            Dim [cstr] As String = chkText
-            If data2Col >= 0 Then  ' 入力２のCSV列が設定されていた場合
+            If dataCol >= 0 Then  ' 入力２のCSV列が設定されていた場合
                 If IsNumeric(sLen) Then
                     Dim intLen As Integer = sLen
-                    If [cstr].Length >= intLen Then
+                    If chkText.Length >= intLen Then
                         ' For "@RIGHT(2)" on "ABCDE", the start is 5 - 2 = 3, giving "DE".
-                        Dim intPos As Integer = [cstr].Length - intLen
-                        strTemp = [cstr].Substring(intPos)
+                        Dim intPos As Integer = chkText.Length - intLen
+                        strTemp = chkText.Substring(intPos)
                     Else
-                        strTemp = [cstr]
+                        strTemp = chkText
                     End If
                 Else
-                    strTemp = [cstr]
+                    strTemp = chkText
                 End If
             Else   ' 入力２のCSV列が設定されていない場合
-                strTemp = [cstr]
+                strTemp = chkText
             End If
-            strUsrFunc = strTemp
         ElseIf InStr(strFunc, "@SPLIT") = 1 Then
             ' The arguments are a delimiter and a 1-based part number. The double quotes and
             ' parentheses are removed first. For example, @SPLIT("-",2) on "A-B-C" gives "B".
             Dim ary As String() = strArgs.Substring(6).Replace("(", "").Replace(")", "").Replace("""", "").Split(",")
-            Dim data2Col As Integer = strCol
-            Dim [cstr] As String = chkText
-            If InStr([cstr], ary(0)) > 0 Then  ' 区切り文字が存在する場合
+            If InStr(chkText, ary(0)) > 0 Then  ' 区切り文字が存在する場合
                 If ary.Count > 1 Then   ' 配列２つ以上の場合
                     ' A part number that is not an integer throws here.
                     Dim index As Integer = CType(ary(1), Integer) - 1
-                    Dim aryData As String() = [cstr].Split(New String() {ary(0)}, StringSplitOptions.None)
+                    Dim aryData As String() = chkText.Split(New String() {ary(0)}, StringSplitOptions.None)
                     ' A part number beyond the number of pieces yields an empty field.
                     If aryData.Count > index Then
                         strTemp = aryData(index)
@@ -1151,26 +1138,23 @@ Public Class Form1
                         strTemp = ""
                     End If
                 ElseIf ary.Count = 1 Then
-                    Dim aryData As String() = [cstr].Split(New String() {ary(0)}, StringSplitOptions.None)
+                    Dim aryData As String() = chkText.Split(New String() {ary(0)}, StringSplitOptions.None)
                     strTemp = aryData(0)
                 Else
-                    strTemp = [cstr]
+                    strTemp = chkText
                 End If
             Else
                 ' When the delimiter is absent, the whole text is kept only for part 1 or no part
                 ' number. Any other part gives an empty field.
                 If ary.Count = 1 OrElse CInt(ary(1)) = 1 Then
-                    strTemp = [cstr]
+                    strTemp = chkText
                 Else
                     strTemp = ""
                 End If
             End If
-            strUsrFunc = strTemp
-        Else
-            ' A formula containing "@" that matches no known name yields an empty field.
-            strUsrFunc = strTemp
         End If
-        Return strUsrFunc
+        ' A formula containing "@" that matches no known name yields an empty field.
+        Return strTemp
 
     End Function
 

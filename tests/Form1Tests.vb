@@ -233,14 +233,14 @@ Public Class Form1Tests
 
     <Test>
     Public Sub FormulasCutAndFormatAsTyped()
-        Dim formula = Function(text As String, data As String) Run("usrFunction", text, data, "0", 0, Nothing)
+        Dim formula = Function(text As String, data As String) Run("usrFunction", text, data, 0, 0, Nothing)
         Assert.AreEqual("2026/12/05", formula("@DATE(yyyy/MM/dd)", "2026/12/05"))
         Assert.AreEqual("b", formula("@SPLIT(""x"",2)", "axb"))
         Assert.AreEqual("c", formula("@SPLIT(""--"",2)", "a-b--c"))
         Assert.AreEqual("AB", formula("@LEFT(2)", "ABCDE"))
         Assert.AreEqual("DE", formula("@RIGHT(2)", "ABCDE"))
         ' The width holds for every row, also when the first row did not match.
-        Assert.AreEqual("005", Run("usrFunction", "@SEQ(3)", "x", "0", 4, Nothing))
+        Assert.AreEqual("005", Run("usrFunction", "@SEQ(3)", "x", 0, 4, Nothing))
     End Sub
 
     <Test>
