@@ -87,13 +87,12 @@ Public Class Form1
 
 
     '===========================================================
-    '   マーチングパターンの読み込み表示
+    '   マッチングパターンの読み込み表示
     '===========================================================
     Private Sub PatternRead(ByVal fileName As String, ByVal patternName As String)
         ' Sheet columns A to F map to grid cells 0, 1, 2, 4, 6 and 7. Cells 3 and 5 are combo
         ' cells that InDataSet fills once a CSV is loaded.
-        Dim xlData As New DataTable
-        xlData = XlRead(fileName, patternName)
+        Dim xlData As DataTable = XlRead(fileName, patternName)
 
         dgv.Rows.Clear()
 
@@ -497,7 +496,6 @@ Public Class Form1
     Private Sub dataGridViewComboBox1_SelectedIndexChanged(sender As Object, e As EventArgs)
         Dim comboBox As DataGridViewComboBoxEditingControl = CType(sender, DataGridViewComboBoxEditingControl)
         Dim row As DataGridViewRow = dgv.CurrentRow
-        Dim cellCmb As DataGridViewComboBoxCell = CType(row.Cells(3), DataGridViewComboBoxCell)
         ' コンボボックス以降のセルにコンボボックスの情報をセット
         If comboBox.SelectedText.ToString = " " Then
             row.Cells(2).Value = 0
@@ -512,7 +510,6 @@ Public Class Form1
     Private Sub dataGridViewComboBox2_SelectedIndexChanged(sender As Object, e As EventArgs)
         Dim comboBox As DataGridViewComboBoxEditingControl = CType(sender, DataGridViewComboBoxEditingControl)
         Dim row As DataGridViewRow = dgv.CurrentRow
-        Dim cellCmb As DataGridViewComboBoxCell = CType(row.Cells(5), DataGridViewComboBoxCell)
         ' コンボボックス以降のセルにコンボボックスの情報をセット
         If comboBox.SelectedText.ToString = " " Then
             row.Cells(4).Value = 0
@@ -530,7 +527,7 @@ Public Class Form1
     End Sub
 
     '===========================================================
-    ' Sumbit ボタンのイベント
+    ' Submit ボタンのイベント
     '===========================================================
     Private Sub btnSubmit_Click(sender As Object, e As EventArgs) Handles btnSubmit.Click
         Dim strOutData As String
